@@ -56,6 +56,12 @@ Public Class StartUpTests
     End Sub
 
     <Fact>
+    Public Sub OdbcStartUpWithoutAPortReachesTheServerOn3306()
+        Assert.Equal(String.Format(Answer, Environment.MachineName, "csuser@localhost"),
+                     FirstLine("02=127.0.0.1", "05=3"))
+    End Sub
+
+    <Fact>
     Public Sub ConnectorNetStartUpWithoutAPortConnectsTo3106()
         Dim Listener As New TcpListener(IPAddress.Loopback, 3106)
         Listener.Start()
