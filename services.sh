@@ -10,7 +10,7 @@ mariadb -e "CREATE DATABASE IF NOT EXISTS cs2002;
   GRANT ALL ON cs2002.* TO csuser@localhost;"
 odbcinst -i -d -f stubs/odbcinst.ini >/dev/null
 if [ -z "${DISPLAY:-}" ]; then
-  Xvfb :99 >/dev/null 2>&1 &
+  Xvfb :99 -noreset >/dev/null 2>&1 &
   export DISPLAY=:99
   sleep 1
 fi
