@@ -83,7 +83,7 @@ Public Class frmInfoDirectStart
         If principal.IsInRole(WindowsBuiltInRole.Administrator) = False And Environment.OSVersion.Version.Major >= 6 Then
             startInfo.UseShellExecute = True
             startInfo.FileName = System.Windows.Forms.Application.StartupPath & "\cspInfoDirectStart.exe"
-            My.Computer.Registry.SetValue("HKEY_LOCAL_MACHINE\SOFTWARE\Microsoft\Windows\CurrentVersion\Run", "DirectStart", startInfo.FileName)
+            My.Computer.Registry.SetValue("HKEY_CURRENT_USER\SOFTWARE\Microsoft\Windows\CurrentVersion\Run", "DirectStart", startInfo.FileName)
         End If
     End Sub
 

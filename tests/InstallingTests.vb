@@ -1,4 +1,5 @@
 Imports System.IO
+Imports System.Reflection
 Imports Microsoft.Win32
 Imports Xunit
 
@@ -13,20 +14,24 @@ Public Class InstallingTests
     Private Const Nobody As Integer = 65534
 
     ''' <summary>
-    ''' Under Mono, root is an administrator and the identity follows the effective uid; HKLM is kept
-    ''' in MONO_REGISTRY_PATH, set here before the registry's first use.
+    ''' Under Mono, root is an administrator and the identity follows the effective uid. HKLM is kept
+    ''' in MONO_REGISTRY_PATH and HKCU in the registry's user store, both set here before the
+    ''' registry's first use; as on Windows, only an administrator (root) may write HKLM.
     ''' </summary>
     <Fact>
     Public Sub InstallingRegistersTheExePathForNonAdministratorsOnly()
         Dim Store As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "registry")
         If Directory.Exists(Store) Then Directory.Delete(Store, True)
-        Directory.CreateDirectory(Store)
+        Directory.CreateDirectory(Path.Combine(Store, "machine"))
         chmod(Store, &O777)
-        Environment.SetEnvironmentVariable("MONO_REGISTRY_PATH", Store)
+        Environment.SetEnvironmentVariable("MONO_REGISTRY_PATH", Path.Combine(Store, "machine"))
+        GetType(Registry).Assembly.GetType("Microsoft.Win32.KeyHandler").GetField("user_store",
+            BindingFlags.NonPublic Or BindingFlags.Static).SetValue(Nothing, Store)
         Dim Form As New frmInfoDirectStart()
 
         Form.installing()
-        Assert.Null(Registry.LocalMachine.CreateSubKey(RunKey).GetValue("DirectStart"))
+        Assert.Null(Registry.CurrentUser.OpenSubKey(RunKey))
+        chmod(Path.Combine(Store, "CurrentUser"), &O777)
 
         Assert.Equal(0, seteuid(Nobody))
         Try
@@ -35,7 +40,7 @@ Public Class InstallingTests
             seteuid(0)
         End Try
         Assert.Equal(System.Windows.Forms.Application.StartupPath & "\cspInfoDirectStart.exe",
-                     Registry.LocalMachine.OpenSubKey(RunKey).GetValue("DirectStart"))
+                     Registry.CurrentUser.OpenSubKey(RunKey).GetValue("DirectStart"))
     End Sub
 
 End Class
