@@ -23,7 +23,6 @@ Public Class InstallingTests
         Dim Store As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "registry")
         If Directory.Exists(Store) Then Directory.Delete(Store, True)
         Directory.CreateDirectory(Path.Combine(Store, "machine"))
-        chmod(Store, &O777)
         Environment.SetEnvironmentVariable("MONO_REGISTRY_PATH", Path.Combine(Store, "machine"))
         GetType(Registry).Assembly.GetType("Microsoft.Win32.KeyHandler").GetField("user_store",
             BindingFlags.NonPublic Or BindingFlags.Static).SetValue(Nothing, Store)
