@@ -60,7 +60,6 @@ Public Class frmInfoDirectStart
     ''' </summary>
     Friend Function SuClientReadToString(ByVal KeyName As String, ByVal iniPath As String) As String
         Dim lpReturnedString As New System.Text.StringBuilder(80)
-        Dim RtnValue As Int32
 
         Dim EffPath As String
         EffPath = System.Windows.Forms.Application.StartupPath & "\" & "SuClient.ini"
@@ -68,7 +67,7 @@ Public Class frmInfoDirectStart
         ' The single-space default means a missing key still yields a string, which callers treat
         ' as empty after trimming. Values of 80 characters or more are cut to 79 by the
         ' 80-character buffer.
-        RtnValue = GetPrivateProfileString("0002", KeyName, " ", lpReturnedString, lpReturnedString.Capacity, EffPath)
+        GetPrivateProfileString("0002", KeyName, " ", lpReturnedString, lpReturnedString.Capacity, EffPath)
         Return RTrim(GetStr(lpReturnedString.ToString, 0))
     End Function
 
