@@ -74,15 +74,13 @@ Public Class frmInfoDirectStart
     Public Sub installing()
         Dim identity As WindowsIdentity
         Dim principal As WindowsPrincipal
-        Dim startInfo As New ProcessStartInfo()
         identity = WindowsIdentity.GetCurrent()
         principal = New WindowsPrincipal(identity)
 
         ' Acts only for non-administrators on Windows Vista or later (major version 6 and up).
         If principal.IsInRole(WindowsBuiltInRole.Administrator) = False And Environment.OSVersion.Version.Major >= 6 Then
-            startInfo.UseShellExecute = True
-            startInfo.FileName = System.Windows.Forms.Application.StartupPath & "\cspInfoDirectStart.exe"
-            My.Computer.Registry.SetValue("HKEY_CURRENT_USER\SOFTWARE\Microsoft\Windows\CurrentVersion\Run", "DirectStart", startInfo.FileName)
+            My.Computer.Registry.SetValue("HKEY_CURRENT_USER\SOFTWARE\Microsoft\Windows\CurrentVersion\Run", "DirectStart",
+                                          System.Windows.Forms.Application.StartupPath & "\cspInfoDirectStart.exe")
         End If
     End Sub
 
